@@ -1,6 +1,6 @@
-Module Program
+Public Module Program
     Function Main(args As String()) As Integer
-        If args.Length < 5 Then
+        If args.Length < 5 OrElse args.Skip(4).Any(Function(a) a.Split("="c).Length <> 2) Then
             Console.Error.WriteLine("usage: Example PATIENT CHART BEGIN END DATE=WEIGHT [DATE=WEIGHT...]")
             Return 1
         End If
